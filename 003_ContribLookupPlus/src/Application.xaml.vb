@@ -1,0 +1,6 @@
+''' <summary>
+''' The startup window is set by StartupUri in the markup.
+''' </summary>
+Public Class Application
+
+End Class
