@@ -71,6 +71,12 @@ Class MainWindow
         win.ShowDialog()
     End Sub
 
+    Private Sub mnuJolieSettings_Click(sender As Object, e As RoutedEventArgs) Handles mnuJolieSettings.Click
+        Dim win As New winJolieSettings
+        win.Owner = Me
+        win.ShowDialog()
+    End Sub
+
     Private Sub mnuExit_Click(sender As Object, e As RoutedEventArgs) Handles mnuExit.Click
         Close()
     End Sub

@@ -6,7 +6,7 @@ Imports System.Windows.Controls
 
 Public Class ucContrib
 
-	Const m_cLookupURL As String = "http://www.invelos.com/Forums.aspx?task=contributionnotes&type=DVD&ProfileUPC="
+	Friend Const m_cLookupURL As String = "http://www.invelos.com/Forums.aspx?task=contributionnotes&type=DVD&ProfileUPC="
 	Dim m_PidList As List(Of String)
 	Dim m_SearchedPid As String
 

@@ -34,6 +34,26 @@ Namespace My
             End Get
         End Property
     End Module
+
+    ''' <summary>
+    ''' My.Application of a WPF program: the assembly information and the running main window.
+    ''' </summary>
+    Class MyWpfApplication
+        Inherits Global.Microsoft.VisualBasic.ApplicationServices.ApplicationBase
+
+        Public ReadOnly Property MainWindow() As Global.System.Windows.Window
+            Get
+                Return Global.System.Windows.Application.Current.MainWindow
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' My.Computer of a WPF program.
+    ''' </summary>
+    Class MyWpfComputer
+        Inherits Global.Microsoft.VisualBasic.Devices.Computer
+    End Class
 End Namespace
 
 #End If
