@@ -32,7 +32,10 @@ Public Class clsAlternateLocations
 
 					RaiseEvent AlternateFound(Nothing, entry.Description)
 					Dim url As String = ucContrib.m_cLookupURL & candidate
-					Dim reply As String = New StreamReader(WebRequest.Create(url).GetResponse.GetResponseStream, Encoding.Default).ReadToEnd
+					Dim reply As String
+					Using reader As New StreamReader(WebRequest.Create(url).GetResponse.GetResponseStream, Encoding.Default)
+						reply = reader.ReadToEnd
+					End Using
 					If Not reply.Contains("No comments have been submitted for this profile.") Then
 						RaiseEvent AlternateFound(url, reply)
 						Return
