@@ -2,7 +2,7 @@ Imports Xunit
 
 Public Class LocalityTests
     <Theory>
-    <InlineData("012345678905", "United States")>
+    <InlineData("712345678904", "United States")>
     <InlineData("0-12345-67890-5", "United States")>
     <InlineData("5012345678900", "United Kingdom")>
     <InlineData("9312345678907.2", "Australia")>

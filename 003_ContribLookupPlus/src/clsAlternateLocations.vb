@@ -24,7 +24,7 @@ Public Class clsAlternateLocations
 	Private Shared Sub Search(ByVal PID As String, ByVal IncludeSearched As Boolean, ByVal Localities As clsLocalities.StructLocation())
 		Try
 			Dim code As String = PID.Split("."c)(0)
-			' Only a 12- or 13-digit barcode has locality candidates.
+			' Only a 12- or 13-digit barcode has locality variants.
 			If (code.Length = 12 OrElse code.Length = 13) AndAlso code.All(AddressOf Char.IsDigit) Then
 				For Each entry In Localities
 					Dim candidate As String = If(entry.ID = "0", code, String.Format("{0}.{1}", code, entry.ID))
