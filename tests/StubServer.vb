@@ -14,9 +14,6 @@ Public Module StubServer
         Directory.CreateDirectory(dataFolder)
         ProfilerStub.ProfilerStub.Start(Port, dataFolder)
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & Port, True)
-        ' Mono holds a connection until its response stream is closed, which clsUpdate leaves to the
-        ' collector; past the default two per host a request would wait for its time-out.
-        ServicePointManager.DefaultConnectionLimit = 20
         Return dataFolder
     End Function
 End Module

@@ -197,7 +197,9 @@ Partial Public Class MainWindow
                     txtUPC.IsEnabled = False
                     mnuStopList.IsEnabled = True
                     m_ListIndex = -1
+                    btnNext.IsEnabled = True
                     MoveNext()
+                    btnPrev.IsEnabled = False
                 Else
                     brdButtons.Visibility = Visibility.Collapsed
                     txtUPC.IsEnabled = True
@@ -273,8 +275,9 @@ Partial Public Class MainWindow
 
         Try
 
-            ' At the last entry this only disables Next and the index stays the same.
-            If m_ListIndex < (m_List.Count - 1) Then
+            ' At the last entry, or with no list loaded, this only disables Next and the index stays
+            ' the same.
+            If m_List IsNot Nothing AndAlso m_ListIndex < (m_List.Count - 1) Then
                 ' Stores the checkbox on the entry being left before the index moves. At -1 there
                 ' is no entry yet.
                 If m_ListIndex >= 0 Then m_List(m_ListIndex).Verified = chkVerified.IsChecked
@@ -311,6 +314,7 @@ Partial Public Class MainWindow
 
         Try
             If m_ListIndex > 0 Then
+                m_List(m_ListIndex).Verified = chkVerified.IsChecked
                 btnNext.IsEnabled = True
                 m_ListIndex -= 1
                 CloseSubWinows()
@@ -368,6 +372,8 @@ Partial Public Class MainWindow
 
             l = New List(Of String)
 
+            ' The shown entry's checkbox is stored first, as MoveNext stores the entry it leaves.
+            If m_ListIndex >= 0 AndAlso m_ListIndex < m_List.Count Then m_List(m_ListIndex).Verified = chkVerified.IsChecked
             For Each p In m_List
                 ' Entries never visited (Nothing) and entries left unticked both count as
                 ' unverified.

@@ -69,16 +69,18 @@ Public Class clsUpdate
 				' A failed download is silent and is reported as no update.
 				Return False
 			End Try
-			Dim reader As New StreamReader(stream)
-			While reader.Peek >= 0
-				' Split with no arguments splits on whitespace, so only "Name Version" lines with
-				' exactly two fields count. A repeated name makes Add throw.
-				Dim tmp() As String = reader.ReadLine.Split
-				If tmp.Count = 2 Then
-					dict.Add(tmp(0), tmp(1))
-					retVal = True
-				End If
-			End While
+			Using reader As New StreamReader(stream)
+				While reader.Peek >= 0
+					' Split with no arguments splits on whitespace, so only "Name Version" lines with
+					' exactly two fields count. A repeated name makes Add throw.
+					Dim tmp() As String = reader.ReadLine.Split
+					If tmp.Count = 2 Then
+						dict.Add(tmp(0), tmp(1))
+						retVal = True
+					End If
+				End While
+			End Using
+			wc.Dispose()
 		Catch ex As Exception
 			clsError.ShowError(ex)
 		End Try

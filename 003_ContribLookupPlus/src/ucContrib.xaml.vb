@@ -42,6 +42,9 @@ Public Class ucContrib
 			Return
 		End If
 
+		' The first page with notes, or the end with none, ends the search, and the handler that
+		' GetHtmlData added is removed again.
+		If URL IsNot Nothing OrElse Data Is Nothing Then RemoveHandler clsAlternateLocations.AlternateFound, AddressOf AlternateFound
 		txtInfo.Text = String.Empty
 		' With no Data, the page for PID "0" is shown. With no URL, only progress text is shown.
 		' With both, the page is loaded and its PIDs are collected.
@@ -159,9 +162,10 @@ Public Class ucContrib
 				Sub()
 					' This runs on a worker thread. After the Await, execution resumes on the UI
 					' thread, so wv2 and spBottom are set directly.
-					Dim stream As Stream = WebRequest.Create(URL).GetResponse.GetResponseStream
-					Dim reader As StreamReader = New StreamReader(stream, Encoding.Default)
-					reply = reader.ReadToEnd
+					Using stream As Stream = WebRequest.Create(URL).GetResponse.GetResponseStream
+						Dim reader As StreamReader = New StreamReader(stream, Encoding.Default)
+						reply = reader.ReadToEnd
+					End Using
 				End Sub)
 
 			' The page is downloaded here for its text and loaded again by WebView2 for display.

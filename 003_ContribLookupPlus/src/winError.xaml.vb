@@ -50,13 +50,15 @@ Public Class winError
 
         Try
             Dim EmailAddress As String = "support@mail.example"
-            Dim Subject As String = String.Format("Error in {0}", txtProgram.Text)
-            ' %0D%0A is an encoded CR LF line break inside a mailto body.
+            Dim Subject As String = Uri.EscapeDataString(String.Format("Error in {0}", txtProgram.Text))
+            ' %0D%0A is an encoded CR LF line break inside a mailto body. The fields are escaped, and
+            ' the error text's bare LF breaks become CR LF.
             Dim Body As String = String.Format("{0} ver. {1}%0D%0A" &
                                                "Time: {2}%0D%0A" &
                                                 "OS: {3}%0D%0A" &
                                                  "%0D%0A" &
-                                                  "{4}", txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbNewLine, "%0D%0A"))
+                                                  "{4}", Uri.EscapeDataString(txtProgram.Text), Uri.EscapeDataString(txtVersion.Text), Uri.EscapeDataString(txtTime.Text),
+                                                  Uri.EscapeDataString(txtOS.Text), Uri.EscapeDataString(txtError.Text).Replace("%0A", "%0D%0A"))
 
             Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", EmailAddress, Subject, Body))
         Catch ex As Exception
