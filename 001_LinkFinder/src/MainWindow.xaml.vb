@@ -39,8 +39,8 @@ Public Class MainWindow
             ofd.Title = "Select exported collection"
 
             If ofd.ShowDialog Then
-                ' The menu stays disabled until the load completes, so a second load cannot start
-                ' over a running one.
+                ' The menu stays disabled until the load and the check that follows it complete, so
+                ' a second load cannot start over a running one.
                 mnuMain.IsEnabled = False
                 m_objData = New ProData
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
@@ -80,7 +80,6 @@ Public Class MainWindow
                 mnuShowProcessing.Header = String.Format("{0} profiles loaded.", m_Dict.Count)
                 pbarLoad.Value = 100
             End If
-            mnuMain.IsEnabled = True
             Run()
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -149,9 +148,10 @@ Public Class MainWindow
     Private Sub GetHtmlData(URL As String, Profile As clsProfile)
         Try
             Dim HtmlData As String = String.Empty
-            Dim myR As Stream = WebRequest.Create(URL).GetResponse().GetResponseStream()
-            ' Encoding.Default is the system ANSI code page.
-            HtmlData = New StreamReader(myR, Encoding.Default).ReadToEnd()
+            Using myR As Stream = WebRequest.Create(URL).GetResponse().GetResponseStream()
+                ' Encoding.Default is the system ANSI code page.
+                HtmlData = New StreamReader(myR, Encoding.Default).ReadToEnd()
+            End Using
 
             ' Codes are compared against ID_Base, not ID.
             If CheckForMatches(HtmlData, Profile.ID_Base) Then
@@ -289,6 +289,8 @@ Public Class MainWindow
 
         Catch ex As Exception
             clsError.ShowError(ex)
+        Finally
+            mnuMain.IsEnabled = True
         End Try
     End Sub
 End Class
