@@ -23,8 +23,9 @@ Public Class winJolieSettings
                 lstErros.Add("Invalid IP Address")
             End If
 
-            If IsNumeric(txtPortNum.Text) = False Then
-                lstErros.Add("Port number must be numeric")
+            Dim port As Integer
+            If Integer.TryParse(txtPortNum.Text, port) = False OrElse port < 1 OrElse port > 65535 Then
+                lstErros.Add("Port number must be a whole number from 1 to 65535")
             End If
 
             ' Settings change only when every field is valid, and setting DialogResult then closes
@@ -32,7 +33,7 @@ Public Class winJolieSettings
             If lstErros.Count = 0 Then
                 'Update the setting from values entered by user
                 clsSettings.IpAddress = txtIpAddress.Text
-                clsSettings.PortNum = CInt(txtPortNum.Text)
+                clsSettings.PortNum = port
                 clsSettings.UseHttpJolie = chkUseJolie.IsChecked.Value
                 clsSettings.UseLocalIP = chkUseLocalIP.IsChecked.Value
                 DialogResult = True
