@@ -44,7 +44,7 @@ Public Class MainWindow
                 mnuMain.IsEnabled = False
                 m_objData = New ProData
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
 
                 mnuShowProcessing.Header = "Loading the xml file"
                 pbarLoad.Value = 0
@@ -69,7 +69,7 @@ Public Class MainWindow
     ''' <summary>
     ''' Run starts even when the load was cancelled, working on whatever the dictionary holds.
     ''' </summary>
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Try
             m_Dict = m_objData.ProfilerDictionary
             m_List = m_objData.TitleList

@@ -23,7 +23,7 @@ Class MainWindow
                 ' Handlers are attached before Load starts, so no progress or completion event is
                 ' missed.
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
                 mnuShowProcessing.Header = "Loading the xml file"
                 pbarLoad.Value = 0
                 m_objData.Load(op.FileName, "")
@@ -39,7 +39,7 @@ Class MainWindow
         pbarLoad.Value = e.ProgressPercentage
     End Sub
 
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         m_Dict = m_objData.ProfilerDictionary
         m_List = m_objData.TitleList
 

@@ -36,7 +36,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Closes every open winContrib window, so none is left over from the profile being left.
     ''' </summary>
-    Private Sub CloseSubWinows()
+    Private Sub CloseSubWindows()
 
         Try
             For Each w As Window In Application.Current.Windows
@@ -282,7 +282,7 @@ Partial Public Class MainWindow
                 ' is no entry yet.
                 If m_ListIndex >= 0 Then m_List(m_ListIndex).Verified = chkVerified.IsChecked
                 btnPrev.IsEnabled = True
-                CloseSubWinows()
+                CloseSubWindows()
                 m_ListIndex += 1
                 pid = m_List(m_ListIndex).PID
                 verified = m_List(m_ListIndex).Verified
@@ -317,7 +317,7 @@ Partial Public Class MainWindow
                 m_List(m_ListIndex).Verified = chkVerified.IsChecked
                 btnNext.IsEnabled = True
                 m_ListIndex -= 1
-                CloseSubWinows()
+                CloseSubWindows()
                 pid = m_List(m_ListIndex).PID
                 txtUPC.Text = pid
                 txtUPC.Foreground = Brushes.Black

@@ -14,10 +14,10 @@ Public Class clsLocalities
 					' return an empty array, the (0) index throws, and the rest of the list is
 					' dropped.
 					Dim dr As DataRow = m_Datatable.Select(String.Format("Order = {0}", i))(0)
-					Dim str As New StructLocation
-					str.ID = dr("ID")
-					str.Description = dr("Description")
-					oList.Add(str)
+					Dim loc As New StructLocation
+					loc.ID = dr("ID")
+					loc.Description = dr("Description")
+					oList.Add(loc)
 				Next
 			Catch ex As Exception
 				clsError.ShowError(ex)

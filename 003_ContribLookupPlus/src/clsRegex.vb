@@ -5,7 +5,7 @@ Public Class clsRegex
 	''' valid part returns False.
 	''' </summary>
 	Public Shared Function IsValidPID(ByVal PID As String)
-		Dim ArValid As Boolean = False
+		Dim IsValid As Boolean = False
 		Try
 			Dim OurExp As Regex() = {New Regex("^\d{13}$"),
 														New Regex("^\d{12}$"),
@@ -15,14 +15,14 @@ Public Class clsRegex
 														New Regex("^I\S{16}$")}
 			For Each exp In OurExp
 				If exp.Match(PID).Success Then
-					ArValid = True
+					IsValid = True
 					Exit For
 				End If
 			Next
 		Catch ex As Exception
 			clsError.ShowError(ex)
 		End Try
-		Return ArValid
+		Return IsValid
 	End Function
 
 
