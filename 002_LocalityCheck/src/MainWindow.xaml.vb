@@ -14,8 +14,7 @@ Class MainWindow
             op.Filter = "Profiler exports (*.xml)|*.xml"
             op.FilterIndex = 0
             op.Title = "Select exported collection"
-            Dim blnResult = op.ShowDialog()
-            If blnResult Then
+            If op.ShowDialog() Then
                 'Prevent multiple threads opening at the same time
                 'Allow only one thread to be available
                 mnuMain.IsEnabled = False
