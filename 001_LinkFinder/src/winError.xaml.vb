@@ -60,8 +60,8 @@ Public Class winError
             ' %0D%0A is a URL-encoded CRLF, used as a line break in the mailto body. The fields are
             ' escaped, and the error text's bare LF breaks become CRLF.
             Dim body As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", _
-                                             Uri.EscapeDataString(txtProgram.Text), Uri.EscapeDataString(txtVersion.Text), Uri.EscapeDataString(txtTime.Text), _
-                                             Uri.EscapeDataString(txtOS.Text), Uri.EscapeDataString(txtError.Text).Replace("%0A", "%0D%0A"))
+                                               Uri.EscapeDataString(txtProgram.Text), Uri.EscapeDataString(txtVersion.Text), Uri.EscapeDataString(txtTime.Text), _
+                                               Uri.EscapeDataString(txtOS.Text), Uri.EscapeDataString(txtError.Text).Replace("%0A", "%0D%0A"))
 
             Dim url As String = String.Format("mailto:{0}?subject={1}&body={2}", address, subject, body)
             Process.Start(url)
